@@ -1,0 +1,1 @@
+(setvar "CMDECHO" 0)
