@@ -11,6 +11,14 @@ Public Class JobTests
                            "(load """ & s.App & "\\CadTools.lsp"")", ";;;END CODE FOR CadTools") & vbLf
     End Function
 
+    ''' <summary>Chiudi, then Yes: the program ends, and Mono writes its registry out.</summary>
+    Private Shared Sub CloseWithYes(s As StandIn)
+        s.Click(Chiudi)
+        Threading.Thread.Sleep(WriteDelay)
+        s.Click("^Yes$")
+        Assert.True(s.Ended())
+    End Sub
+
     <Fact>
     Sub InstallFromTheWindowAddsThePlugInToBothCads()
         Using s As New StandIn()
@@ -45,9 +53,7 @@ Public Class JobTests
             s.Click("^Ok$")
             s.PressEnterOnBox()
             Assert.False(s.Ended(3))
-            s.Click(Chiudi)
-            s.Click("^Yes$")
-            Assert.True(s.Ended())
+            CloseWithYes(s)
             Assert.Equal(before, s.Snapshot())
         End Using
     End Sub
@@ -91,9 +97,7 @@ Public Class JobTests
             s.Click(Chiudi)
             s.Click("^No$")
             Assert.False(s.Ended(3))
-            s.Click(Chiudi)
-            s.Click("^Yes$")
-            Assert.True(s.Ended())
+            CloseWithYes(s)
         End Using
     End Sub
 
@@ -125,9 +129,7 @@ Public Class JobTests
             s.Start()
             s.PressEnterOnBox()
             Assert.NotNull(s.Window("^ERROR = "))
-            s.Click(Chiudi)
-            s.Click("^Yes$")
-            Assert.True(s.Ended())
+            CloseWithYes(s)
             Assert.Equal(before, s.Snapshot())
         End Using
     End Sub

@@ -15,6 +15,12 @@ Public Class StandIn
     Public Const BricsKey As String = "software/bricsys/bricscad/v20x64/en_us"
     Public Const UserLine As String = "(setvar ""CMDECHO"" 0)"
 
+    ''' <summary>
+    ''' Mono writes registry changes to its files 3 s after them. A process that ends on a message box
+    ''' may die of a GDI+ error in a finalizer before its own exit-time write, so a box that ends the
+    ''' program is answered only after this wait.
+    ''' </summary>
+    Public Const WriteDelay As Integer = 3500
     Private Shared ReadOnly Repo As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../.."))
     Public ReadOnly Root As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
     Public ReadOnly App As String = Root & "/app"
@@ -78,6 +84,7 @@ Public Class StandIn
 
     ''' <summary>Enter on the message box (captioned FindCAD): its default button, OK. (xdotool's names ignore case, so "OK" finds Ok too.)</summary>
     Public Sub PressEnterOnBox()
+        Threading.Thread.Sleep(WriteDelay)
         Click("^FindCAD$")
         Run("xdotool", "key Return")
     End Sub
