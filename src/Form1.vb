@@ -54,8 +54,14 @@ Public Class Form1
                         Dim RegKey As Microsoft.Win32.RegistryKey
                         RegKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name & "\Dialogs\Appload\Startup", True)
                         If RegKey IsNot Nothing Then
-                            ' Only that one value is deleted, and the count is lowered by one.
+                            ' That value is deleted and the entries after it move down one place,
+                            ' so the suite stays 1 to NumStartup when the count is lowered by one.
                             RegKey.DeleteValue(IndiceNumStartup & "Startup")
+                            For IndiceSpostato As Integer = IndiceNumStartup + 1 To NumChiavi
+                                RegKey.SetValue((IndiceSpostato - 1) & "Startup", RegKey.GetValue(IndiceSpostato & "Startup"))
+                                RegKey.DeleteValue(IndiceSpostato & "Startup")
+                            Next
+                            RegKey.Close()
                         End If
                         NumChiavi = NumChiavi - 1
                         My.Computer.Registry.SetValue(KeySearchedRegistry, "NumStartup", NumChiavi)
@@ -96,6 +102,11 @@ Public Class Form1
                                     RegKey = Microsoft.Win32.Registry.Users.OpenSubKey(key_name & "\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name1 & "\Dialogs\Appload\Startup", True)
                                     If RegKey IsNot Nothing Then
                                         RegKey.DeleteValue(IndiceNumStartup & "Startup")
+                                        For IndiceSpostato As Integer = IndiceNumStartup + 1 To NumChiavi
+                                            RegKey.SetValue((IndiceSpostato - 1) & "Startup", RegKey.GetValue(IndiceSpostato & "Startup"))
+                                            RegKey.DeleteValue(IndiceSpostato & "Startup")
+                                        Next
+                                        RegKey.Close()
                                     End If
                                     NumChiavi = NumChiavi - 1
                                     My.Computer.Registry.SetValue(KeySearchedRegistry, "NumStartup", NumChiavi)
@@ -140,9 +151,8 @@ Public Class Form1
         ' The temporary file sits beside the original, with the last four characters (.lsp)
         ' replaced: ...\Support\on_doc_load.lsp becomes ...\Support\on_doc_load_TMP.lsp.
         FilePercorsoBricsCAD_TMP = PercorsoBricsCAD.Substring(0, Len(PercorsoBricsCAD) - 4) & "_TMP.lsp"
-        ' Read and rewritten with the StreamReader and StreamWriter defaults, so the result is
-        ' UTF-8.
-        tr = New IO.StreamReader(PercorsoBricsCAD)
+        ' Read and rewritten as Windows-1252 (ANSI), so accented characters are kept.
+        tr = New IO.StreamReader(PercorsoBricsCAD, GetEncoding(1252))
         tw = New IO.StreamWriter(FilePercorsoBricsCAD_TMP)
         Mytext = tr.ReadLine
         If Mytext = ";;;BEGIN CODE FOR " & Split(SearchStr, "=")(1) Then
@@ -182,7 +192,7 @@ Public Class Form1
         ' The original is overwritten only after the temporary copy is complete and closed. The
         ' same file cannot be open for reading and writing at once.
         tr = New IO.StreamReader(FilePercorsoBricsCAD_TMP)
-        tw = New IO.StreamWriter(PercorsoBricsCAD)
+        tw = New IO.StreamWriter(PercorsoBricsCAD, False, GetEncoding(1252))
         Mytext = tr.ReadLine
         While Mytext IsNot Nothing
             tw.WriteLine(Mytext)
@@ -217,6 +227,7 @@ Public Class Form1
     ''' </summary>
     Private Sub ImpostaRegistroSistemaAutoCAD(ByVal PercorsoAutoCAD As String, ByVal LanguageAutoCAD As String, ByVal VersioneAutoCAD As String, ByVal VersioneCodAutoCAD As String, ByVal VersioneCriptAutoCAD As String, ByVal FileToLoad As String)
         Dim NumStartup As String
+        Dim NumHistory As String
         Dim Countdisp As Integer = 1
         Dim HoMantenutoAutoCADPrecedente As String
         HoMantenutoAutoCADPrecedente = "no"
@@ -276,11 +287,11 @@ Public Class Form1
                         If HoMantenutoAutoCADPrecedente = "no" Then
                             ' NumStartup holds text here, but + with an Integer adds numerically.
                             ' So "2" becomes 3 and the new entry is 3Startup, not 21Startup.
-                            ' History gets the same index, and NumHistory is set to the Startup
-                            ' count rather than to its own previous count.
+                            ' History gets the next index after its own NumHistory entries.
                             NumStartup = NumStartup + 1
-                            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name & "\Dialogs\Appload\History", NumStartup & "Startup", FileToLoad)
-                            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name & "\Dialogs\Appload\History", "NumHistory", NumStartup)
+                            NumHistory = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name & "\Dialogs\Appload\History", "NumHistory", 0) + 1
+                            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name & "\Dialogs\Appload\History", NumHistory & "Startup", FileToLoad)
+                            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name & "\Dialogs\Appload\History", "NumHistory", NumHistory)
                             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name & "\Dialogs\Appload\Startup", NumStartup & "Startup", FileToLoad)
                             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name & "\Dialogs\Appload\Startup", "NumStartup", NumStartup)
                         End If
@@ -315,8 +326,9 @@ Public Class Form1
                                         End While
                                         If HoMantenutoAutoCADPrecedente = "no" Then
                                             NumStartup = NumStartup + 1
-                                            My.Computer.Registry.SetValue("HKEY_USERS\" & key_name & "\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name1 & "\Dialogs\Appload\History", NumStartup & "Startup", FileToLoad)
-                                            My.Computer.Registry.SetValue("HKEY_USERS\" & key_name & "\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name1 & "\Dialogs\Appload\History", "NumHistory", NumStartup)
+                                            NumHistory = My.Computer.Registry.GetValue("HKEY_USERS\" & key_name & "\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name1 & "\Dialogs\Appload\History", "NumHistory", 0) + 1
+                                            My.Computer.Registry.SetValue("HKEY_USERS\" & key_name & "\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name1 & "\Dialogs\Appload\History", NumHistory & "Startup", FileToLoad)
+                                            My.Computer.Registry.SetValue("HKEY_USERS\" & key_name & "\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name1 & "\Dialogs\Appload\History", "NumHistory", NumHistory)
                                             My.Computer.Registry.SetValue("HKEY_USERS\" & key_name & "\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name1 & "\Dialogs\Appload\Startup", NumStartup & "Startup", FileToLoad)
                                             My.Computer.Registry.SetValue("HKEY_USERS\" & key_name & "\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name1 & "\Dialogs\Appload\Startup", "NumStartup", NumStartup)
                                         End If
@@ -438,7 +450,7 @@ Public Class Form1
             Dim caricaAutoCAD As String = "no"
             Dim caricaStartup As String = "si"
             FilePercorsoBricsCAD_TMP = PercorsoBricsCAD.Substring(0, Len(PercorsoBricsCAD) - 4) & "_TMP.lsp"
-            tr = New IO.StreamReader(PercorsoBricsCAD)
+            tr = New IO.StreamReader(PercorsoBricsCAD, GetEncoding(1252))
             tw = New IO.StreamWriter(FilePercorsoBricsCAD_TMP)
             Mytext = tr.ReadLine
             If Mytext = ";;;BEGIN CODE FOR " & Split(SearchStr, "=")(1) Then
@@ -507,7 +519,7 @@ Public Class Form1
             tr.Close()
             tw.Close()
             tr = New IO.StreamReader(FilePercorsoBricsCAD_TMP)
-            tw = New IO.StreamWriter(PercorsoBricsCAD)
+            tw = New IO.StreamWriter(PercorsoBricsCAD, False, GetEncoding(1252))
             Mytext = tr.ReadLine
             While Mytext IsNot Nothing
                 tw.WriteLine(Mytext)
@@ -943,6 +955,8 @@ Public Class Form1
         Questione = MsgBox((StringaLocalizzata("ATTENZIONE!!") & Chr(13) & Chr(13) & StringaLocalizzata("Sei sicuro di voler chiudere questa finestra senza installare l'applicazione") & " '" & NomeApp.Text & "'?" & Chr(13) & StringaLocalizzata("In questo caso l'applicazione non potrà funzionare...") & Chr(13) & Chr(13) & StringaLocalizzata("Continuare con la chiusura?")), MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.OkCancel + MsgBoxStyle.Critical + MsgBoxStyle.Question)
         If Questione = MsgBoxResult.Yes Then
             End 'Esce dal programma 
+        Else
+            e.Cancel = True
         End If
     End Sub
     Private Sub PictureBox1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox1.Click

@@ -38,7 +38,7 @@ Public Class JobTests
             For Each hive As String In {HKCU, HKU}
                 Assert.Equal("2", s.Value(hive & Appload & "startup", "NumStartup"))
                 Assert.Equal(s.App & "\CadTools.lsp", s.Value(hive & Appload & "startup", "2Startup"))
-                Assert.Equal(s.App & "\CadTools.lsp", s.Value(hive & Appload & "history", "2Startup"))
+                Assert.Equal(s.App & "\CadTools.lsp", s.Value(hive & Appload & "history", "1Startup"))
             Next
             Assert.False(IO.Directory.Exists(s.Root & "/registry/Users/" & Sid.ToLower() & "_classes"))
             Assert.False(IO.Directory.Exists(s.Root & "/registry/Users/" & Sid & "_Classes/software"))
@@ -76,16 +76,23 @@ Public Class JobTests
     <Fact>
     Sub RemoveTakesOutTheBlockAndTheStartupEntry()
         Using s As New StandIn()
+            Dim ansi As String = UserLine & " ; quote in mm, città"
+            IO.File.WriteAllText(s.Root & "/BricsCAD/Support/on_doc_load.lsp", ansi & vbLf, Text.Encoding.GetEncoding(1252))
             s.RunAlone("I", "BricsCAD")
             s.RunAlone("I", "AutoCAD")
+            For Each hive As String In {HKCU, HKU} ' a file the user adds to the suite after the plug-in
+                Dim file As String = s.Root & "/" & hive & Appload & "startup/values.xml"
+                IO.File.WriteAllText(file, IO.File.ReadAllText(file).Replace(">2<", ">3<").Replace("</values>", "<value name=""3Startup"" type=""string"">C:\Quote.lsp</value></values>"))
+            Next
             s.Start("-U")
             s.PressEnterOnBox()
             Assert.True(s.Ended())
-            Assert.Equal(UserLine & vbLf, s.Lsp)
+            Assert.Equal(ansi & vbLf, s.Lsp)
             For Each hive As String In {HKCU, HKU}
-                Assert.Equal("1", s.Value(hive & Appload & "startup", "NumStartup"))
+                Assert.Equal("2", s.Value(hive & Appload & "startup", "NumStartup"))
                 Assert.NotNull(s.Value(hive & Appload & "startup", "1Startup"))
-                Assert.Null(s.Value(hive & Appload & "startup", "2Startup"))
+                Assert.Equal("C:\Quote.lsp", s.Value(hive & Appload & "startup", "2Startup"))
+                Assert.Null(s.Value(hive & Appload & "startup", "3Startup"))
             Next
         End Using
     End Sub

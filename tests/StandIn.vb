@@ -91,7 +91,7 @@ Public Class StandIn
 
     Public ReadOnly Property Lsp As String
         Get
-            Return IO.File.ReadAllText(Root & "/BricsCAD/Support/on_doc_load.lsp")
+            Return IO.File.ReadAllText(Root & "/BricsCAD/Support/on_doc_load.lsp", Text.Encoding.GetEncoding(1252))
         End Get
     End Property
 
