@@ -609,9 +609,8 @@ Public Class Form1
     End Sub
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         Dim Questione As DialogResult
-        ' The flags add up: 2 + 1 = 3 gives Yes/No/Cancel buttons, and 16 + 32 = 48 gives the
-        ' exclamation icon. Only Yes ends the program.
-        Questione = MsgBox((StringaLocalizzata("ATTENZIONE!!") & Chr(13) & Chr(13) & StringaLocalizzata("Sei sicuro di voler chiudere questa finestra senza installare l'applicazione") & " '" & NomeApp.Text & "'?" & Chr(13) & StringaLocalizzata("In questo caso l'applicazione non potrà funzionare...") & Chr(13) & Chr(13) & StringaLocalizzata("Continuare con la chiusura?")), MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.OkCancel + MsgBoxStyle.Critical + MsgBoxStyle.Question)
+        ' Only Yes ends the program.
+        Questione = MsgBox((StringaLocalizzata("ATTENZIONE!!") & Chr(13) & Chr(13) & StringaLocalizzata("Sei sicuro di voler chiudere questa finestra senza installare l'applicazione") & " '" & NomeApp.Text & "'?" & Chr(13) & StringaLocalizzata("In questo caso l'applicazione non potrà funzionare...") & Chr(13) & Chr(13) & StringaLocalizzata("Continuare con la chiusura?")), MsgBoxStyle.YesNoCancel + MsgBoxStyle.Exclamation)
         If Questione = MsgBoxResult.Yes Then
             End
         End If
@@ -952,7 +951,7 @@ Public Class Form1
     End Sub
     Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Dim Questione As DialogResult
-        Questione = MsgBox((StringaLocalizzata("ATTENZIONE!!") & Chr(13) & Chr(13) & StringaLocalizzata("Sei sicuro di voler chiudere questa finestra senza installare l'applicazione") & " '" & NomeApp.Text & "'?" & Chr(13) & StringaLocalizzata("In questo caso l'applicazione non potrà funzionare...") & Chr(13) & Chr(13) & StringaLocalizzata("Continuare con la chiusura?")), MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.OkCancel + MsgBoxStyle.Critical + MsgBoxStyle.Question)
+        Questione = MsgBox((StringaLocalizzata("ATTENZIONE!!") & Chr(13) & Chr(13) & StringaLocalizzata("Sei sicuro di voler chiudere questa finestra senza installare l'applicazione") & " '" & NomeApp.Text & "'?" & Chr(13) & StringaLocalizzata("In questo caso l'applicazione non potrà funzionare...") & Chr(13) & Chr(13) & StringaLocalizzata("Continuare con la chiusura?")), MsgBoxStyle.YesNoCancel + MsgBoxStyle.Exclamation)
         If Questione = MsgBoxResult.Yes Then
             End 'Esce dal programma 
         Else
