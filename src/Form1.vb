@@ -732,14 +732,14 @@ Public Class Form1
                     ' Each version is probed in three places: the native key with an x64 suffix
                     ' (listed as 64bit), the native key without it, and the Wow6432Node key (both
                     ' listed as 32bit).
-                    KeySearched = "SOFTWARE\Bricsys\Bricscad\V" & Format(VersBricscad, "") & "x64"
+                    KeySearched = "SOFTWARE\Bricsys\Bricscad\V" & VersBricscad & "x64"
                     Using RegistryKey As RegistryKey = Registry.LocalMachine.OpenSubKey(KeySearched, True)
                         If Not RegistryKey Is Nothing Then
                             Dim key_name As String
                             ' Each subkey name becomes the language column and is later used to
                             ' build the profile key in CompilaIcadLSP.
                             For Each key_name In RegistryKey.GetSubKeyNames
-                                PercorsoBricsCAD = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Bricsys\Bricscad\V" & Format(VersBricscad, "") & "x64" & "\" & key_name & "\", "InstallDir", Nothing)
+                                PercorsoBricsCAD = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Bricsys\Bricscad\V" & VersBricscad & "x64" & "\" & key_name & "\", "InstallDir", Nothing)
                                 ' Nothing equals "" in VB, so a missing InstallDir skips the
                                 ' subkey as well.
                                 If PercorsoBricsCAD <> "" Then 'Vuol dire che il prodotto è istallato
@@ -749,69 +749,69 @@ Public Class Form1
                                         PercorsoBricsCAD = PercorsoBricsCAD & "\"
                                     End If
                                     ' A missing current profile falls back to "default".
-                                    ProfiloCorrente = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\Bricsys\Bricscad\V" & Format(VersBricscad, "") & "x64" & "\" & key_name & "\Profiles\", "CurProfile", Nothing)
+                                    ProfiloCorrente = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\Bricsys\Bricscad\V" & VersBricscad & "x64" & "\" & key_name & "\Profiles\", "CurProfile", Nothing)
                                     If ProfiloCorrente = "" Then
                                         ProfiloCorrente = "default"
                                     End If
-                                    PopolaListView("BricsCAD", "64bit", "V" & Format(VersBricscad, ""), key_name, PercorsoBricsCAD, ProfiloCorrente, "", "")
+                                    PopolaListView("BricsCAD", "64bit", "V" & VersBricscad, key_name, PercorsoBricsCAD, ProfiloCorrente, "", "")
                                     CadTrovato = "si"
                                 End If
                             Next key_name
                         End If
                     End Using
-                    ' VersBricscad is text, but Val and Format step it as a number, so "9" goes to
+                    ' VersBricscad is text, but + with an Integer adds numerically, so "9" goes to
                     ' "10". The loop condition also compares it numerically with maxversione.
-                    VersBricscad = Format(Val(VersBricscad) + 1, "")
+                    VersBricscad = VersBricscad + 1
                 Loop
 
                 VersBricscad = MinVersione
                 Do While VersBricscad <= maxversione
-                    KeySearched = "SOFTWARE\Bricsys\Bricscad\V" & Format(VersBricscad, "")
+                    KeySearched = "SOFTWARE\Bricsys\Bricscad\V" & VersBricscad
                     Using RegistryKey As RegistryKey = Registry.LocalMachine.OpenSubKey(KeySearched, True)
                         If Not RegistryKey Is Nothing Then
                             Dim key_name As String
                             For Each key_name In RegistryKey.GetSubKeyNames
-                                PercorsoBricsCAD = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Bricsys\Bricscad\V" & Format(VersBricscad, "") & "\" & key_name & "\", "InstallDir", Nothing)
+                                PercorsoBricsCAD = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Bricsys\Bricscad\V" & VersBricscad & "\" & key_name & "\", "InstallDir", Nothing)
                                 If PercorsoBricsCAD <> "" Then 'Vuol dire che il prodotto è istallato
                                     If PercorsoBricsCAD.Substring(Len(PercorsoBricsCAD) - 1, 1) <> "\" Then
                                         PercorsoBricsCAD = PercorsoBricsCAD & "\"
                                     End If
-                                    ProfiloCorrente = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\Bricsys\Bricscad\V" & Format(VersBricscad, "") & "\" & key_name & "\Profiles\", "CurProfile", Nothing)
+                                    ProfiloCorrente = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\Bricsys\Bricscad\V" & VersBricscad & "\" & key_name & "\Profiles\", "CurProfile", Nothing)
                                     If ProfiloCorrente = "" Then
                                         ProfiloCorrente = "default"
                                     End If
-                                    PopolaListView("BricsCAD", "32bit", "V" & Format(VersBricscad, ""), key_name, PercorsoBricsCAD, ProfiloCorrente, "", "")
+                                    PopolaListView("BricsCAD", "32bit", "V" & VersBricscad, key_name, PercorsoBricsCAD, ProfiloCorrente, "", "")
                                     CadTrovato = "si"
                                 End If
                             Next key_name
                         End If
                     End Using
-                    VersBricscad = Format(Val(VersBricscad) + 1, "")
+                    VersBricscad = VersBricscad + 1
                 Loop
 
                 VersBricscad = MinVersione
                 Do While VersBricscad <= maxversione
-                    KeySearched = "SOFTWARE\Wow6432Node\Bricsys\Bricscad\V" & Format(VersBricscad, "")
+                    KeySearched = "SOFTWARE\Wow6432Node\Bricsys\Bricscad\V" & VersBricscad
                     Using RegistryKey As RegistryKey = Registry.LocalMachine.OpenSubKey(KeySearched, True)
                         If Not RegistryKey Is Nothing Then
                             Dim key_name As String
                             For Each key_name In RegistryKey.GetSubKeyNames
-                                PercorsoBricsCAD = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Bricsys\Bricscad\V" & Format(VersBricscad, "") & "\" & key_name & "\", "InstallDir", Nothing)
+                                PercorsoBricsCAD = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Bricsys\Bricscad\V" & VersBricscad & "\" & key_name & "\", "InstallDir", Nothing)
                                 If PercorsoBricsCAD <> "" Then 'Vuol dire che il prodotto è istallato
                                     If PercorsoBricsCAD.Substring(Len(PercorsoBricsCAD) - 1, 1) <> "\" Then
                                         PercorsoBricsCAD = PercorsoBricsCAD & "\"
                                     End If
-                                    ProfiloCorrente = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\Wow6432Node\Bricsys\Bricscad\V" & Format(VersBricscad, "") & "\" & key_name & "\Profiles\", "CurProfile", Nothing)
+                                    ProfiloCorrente = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\Wow6432Node\Bricsys\Bricscad\V" & VersBricscad & "\" & key_name & "\Profiles\", "CurProfile", Nothing)
                                     If ProfiloCorrente = "" Then
                                         ProfiloCorrente = "default"
                                     End If
-                                    PopolaListView("BricsCAD", "32bit", "V" & Format(VersBricscad, ""), key_name, PercorsoBricsCAD, ProfiloCorrente, "", "")
+                                    PopolaListView("BricsCAD", "32bit", "V" & VersBricscad, key_name, PercorsoBricsCAD, ProfiloCorrente, "", "")
                                     CadTrovato = "si"
                                 End If
                             Next key_name
                         End If
                     End Using
-                    VersBricscad = Format(Val(VersBricscad) + 1, "")
+                    VersBricscad = VersBricscad + 1
                 Loop
             End If
 
@@ -883,7 +883,7 @@ Public Class Form1
                     If ValoreComando1 <> "-U" And ValoreComando2 <> "" Then
                         'Se non ci sono piu di un programma trovato (es: carico di AutoCAD2010) 
                         'allora carico automaticamente altrimenti visualizzo le scelte:
-                        If ListView1.Items.Count = "1" And Readline5 = "no" Then
+                        If ListView1.Items.Count = 1 And Readline5 = "no" Then
                             Me.Hide()
                             ImpostaRegistroSistemaAutoCAD(PercorsoAutoCAD, LanguageAutoCAD, VersioneAutoCAD, CodiceAutoCAD, CodiceAutoCADCriptato, PercorsoFileLoadAutoCAD)
                             End
@@ -900,7 +900,7 @@ Public Class Form1
                     ProfiloCorrente = ListView1.Items(0).SubItems(5).Text
                     'Se non ci sono piu di un programma trovato (es: carico di bricscad15 64bit) 
                     'allora carico automaticamente altrimenti visualizzo le scelte:
-                    If ListView1.Items.Count = "1" And Readline5 = "no" Then
+                    If ListView1.Items.Count = 1 And Readline5 = "no" Then
                         Me.Hide()
                         CompilaIcadLSP(PercorsoBricsCAD, VersioneBricsCAD, LanguageBricsCAD, ProfiloCorrente, Bit)
                         End
