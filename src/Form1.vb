@@ -146,7 +146,6 @@ Public Class Form1
         LoadctrlAppurl = tr.ReadLine()
         tr.Close()
         Dim caricaAutoCAD As String = "no"
-        Dim caricaStartup As String = "si"
 
         ' The temporary file sits beside the original, with the last four characters (.lsp)
         ' replaced: ...\Support\on_doc_load.lsp becomes ...\Support\on_doc_load_TMP.lsp.
@@ -448,7 +447,6 @@ Public Class Form1
         Else
             'Primo carico il contenuto attualmente presente nel file on_doc_load.lsp e mi copio il contenuto in una variabile. Ripulisco il file di partenza copiando il solo contenuto del file on_doc_load.lsp originale, poi faccio seguire il codice relativo al nuovo programma da caricare
             Dim caricaAutoCAD As String = "no"
-            Dim caricaStartup As String = "si"
             FilePercorsoBricsCAD_TMP = PercorsoBricsCAD.Substring(0, Len(PercorsoBricsCAD) - 4) & "_TMP.lsp"
             tr = New IO.StreamReader(PercorsoBricsCAD, GetEncoding(1252))
             tw = New IO.StreamWriter(FilePercorsoBricsCAD_TMP)
@@ -569,7 +567,6 @@ Public Class Form1
         Dim LanguageBricsCAD As String
         Dim VersioneBricsCAD As String
         Dim Bitup As String
-        Dim TotalCheckedItems As Integer = 0
         If (ListView1.CheckedItems.Count < 1) Then
             MsgBox((StringaLocalizzata("Non è stato selezionato alcun CAD!") & Chr(13) & StringaLocalizzata("Selezionare un CAD per continuare.")), MsgBoxStyle.Critical)
         Else
@@ -689,7 +686,6 @@ Public Class Form1
             End If
         Else
             Dim tr As IO.StreamReader = Nothing
-            Dim Readline As String = Nothing
             tr = New IO.StreamReader(fnm)
             SearchStr = tr.ReadLine        '--->Nome dell'app
             Readline1 = tr.ReadLine        '--->Vers minima
