@@ -126,10 +126,10 @@ Public Class Form1
     Private Sub RimuoviAppBricsCAD(ByVal PercorsoBricsCAD As String)
         Dim SearchStr As String
         Dim FilePercorsoBricsCAD_TMP As String
-        Dim VersioneAutoCAD As String
-        Dim LinguaAutoCAD As String
-        Dim HoMantenutoAutoCADPrecedente As String
-        Dim MantProfiliAutoCADPrecedente As String
+        Dim MinVersione As String
+        Dim maxversione As String
+        Dim MinAnnoAutoCAD As String
+        Dim maxAnnoAutoCAD As String
         Dim LoaderAppurl As String
         Dim LoadctrlAppurl As String
         Dim fnm As String = Application.StartupPath & "\FindCAD.txt"   '--->Legge la versione
@@ -138,10 +138,10 @@ Public Class Form1
         Dim Mytext As String
         tr = New IO.StreamReader(fnm)
         SearchStr = tr.ReadLine()   '--->Nome dell'app
-        VersioneAutoCAD = tr.ReadLine() '--->Vers minima
-        LinguaAutoCAD = tr.ReadLine()  '--->Vers massima
-        HoMantenutoAutoCADPrecedente = tr.ReadLine()
-        MantProfiliAutoCADPrecedente = tr.ReadLine()
+        MinVersione = tr.ReadLine() '--->Vers minima
+        maxversione = tr.ReadLine() '--->Vers massima
+        MinAnnoAutoCAD = tr.ReadLine()
+        maxAnnoAutoCAD = tr.ReadLine()
         LoaderAppurl = tr.ReadLine()
         LoadctrlAppurl = tr.ReadLine()
         tr.Close()
@@ -346,12 +346,12 @@ Public Class Form1
     ''' of its 18 lines is fixed.
     ''' </summary>
     Private Sub CompilaIcadLSP(ByVal PercorsoBricsCAD As String, ByVal VersBricscad As String, ByVal LanguageProg As String, ByVal NameProfiloCorrente As String, ByVal Bit As String)
-        Dim HoMantenutoAutoCADPrecedente As String
-        Dim MantProfiliAutoCADPrecedente As String
+        Dim MinAnnoAutoCAD As String
+        Dim maxAnnoAutoCAD As String
         Dim SearchStr As String
         Dim FilePercorsoBricsCAD_TMP As String
-        Dim VersioneAutoCAD As String
-        Dim LinguaAutoCAD As String
+        Dim MinVersione As String
+        Dim maxversione As String
         Dim LoaderAppurl As String
         Dim LoadctrlAppurl As String
         Dim SecureloadAppurl As String
@@ -373,10 +373,10 @@ Public Class Form1
         tr = New IO.StreamReader(fnm)
 
         SearchStr = tr.ReadLine                       '--->Nome dell'app
-        VersioneAutoCAD = tr.ReadLine()               '--->Vers minima
-        LinguaAutoCAD = tr.ReadLine()                 '--->Vers massima
-        HoMantenutoAutoCADPrecedente = tr.ReadLine()
-        MantProfiliAutoCADPrecedente = tr.ReadLine()
+        MinVersione = tr.ReadLine()                   '--->Vers minima
+        maxversione = tr.ReadLine()                   '--->Vers massima
+        MinAnnoAutoCAD = tr.ReadLine()
+        maxAnnoAutoCAD = tr.ReadLine()
         LoaderAppurl = tr.ReadLine()
         LoadctrlAppurl = tr.ReadLine()
         SecureloadAppurl = tr.ReadLine()
@@ -621,15 +621,15 @@ Public Class Form1
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim MinVersione As Integer
         Dim maxversione As Integer
-        Dim MinBiti As Integer
-        Dim maxBiti As Integer
+        Dim MinAnnoAutoCAD As Integer
+        Dim maxAnnoAutoCAD As Integer
         Dim SearchStr As String
         Dim Readline1 As String
         Dim Readline2 As String
         Dim Readline3 As String
         Dim Readline4 As String
-        Dim Readline5 As String
-        Dim Readline6 As String
+        Dim LoaderAppurl As String
+        Dim LoadctrlAppurl As String
         Dim PercorsoFileLoadAutoCAD As String
         Dim PercorsoBricsCAD As String
         Dim Bit As String
@@ -692,25 +692,25 @@ Public Class Form1
             Readline2 = tr.ReadLine        '--->Vers massima
             Readline3 = tr.ReadLine
             Readline4 = tr.ReadLine
-            Readline5 = tr.ReadLine
-            Readline6 = tr.ReadLine
+            LoaderAppurl = tr.ReadLine
+            LoadctrlAppurl = tr.ReadLine
             PercorsoFileLoadAutoCAD = tr.ReadLine
             tr.Close()
 
             MinVersione = Val(Split(Readline1, "=")(1))
             maxversione = Val(Split(Readline2, "=")(1))
-            MinBiti = Val(Split(Readline3, "=")(1))
-            maxBiti = Val(Split(Readline4, "=")(1))
+            MinAnnoAutoCAD = Val(Split(Readline3, "=")(1))
+            maxAnnoAutoCAD = Val(Split(Readline4, "=")(1))
             ' A zero maximum becomes 100, so with a minimum of 10 the BricsCAD scan probes V10 to
             ' V100.
             If maxversione = 0 Then
                 maxversione = 100
             End If
-            If maxBiti = 0 Then
-                maxBiti = 100
+            If maxAnnoAutoCAD = 0 Then
+                maxAnnoAutoCAD = 100
             End If
 
-            Readline5 = Split(Readline5, "=")(1)
+            LoaderAppurl = Split(LoaderAppurl, "=")(1)
             PercorsoFileLoadAutoCAD = Split(PercorsoFileLoadAutoCAD, "=")(1)
             Label_FileToLoadForAutoCAD.Text = PercorsoFileLoadAutoCAD
 
@@ -832,7 +832,7 @@ Public Class Form1
                                         ' in ProductName.
                                         nomeCad = Split(dic, " 2")(0)
                                         VersioneAutoCAD = Mid(dic, Len(nomeCad) + 2, 4)
-                                        If ((Val(VersioneAutoCAD) >= MinBiti) And (Val(VersioneAutoCAD) <= maxBiti)) Then
+                                        If ((Val(VersioneAutoCAD) >= MinAnnoAutoCAD) And (Val(VersioneAutoCAD) <= maxAnnoAutoCAD)) Then
                                             LanguageAutoCAD = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Autodesk\AutoCAD\" & VersioneCodice & "\" & VersioneCriptata, "Language", Nothing)
                                             PercorsoAutoCAD = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Autodesk\AutoCAD\" & VersioneCodice & "\" & VersioneCriptata, "AcadLocation", Nothing)
                                             ' A product without both Language and AcadLocation is
@@ -879,7 +879,7 @@ Public Class Form1
                     If ValoreComando1 <> "-U" And ValoreComando2 <> "" Then
                         'Se non ci sono piu di un programma trovato (es: carico di AutoCAD2010) 
                         'allora carico automaticamente altrimenti visualizzo le scelte:
-                        If ListView1.Items.Count = 1 And Readline5 = "no" Then
+                        If ListView1.Items.Count = 1 And LoaderAppurl = "no" Then
                             Me.Hide()
                             ImpostaRegistroSistemaAutoCAD(PercorsoAutoCAD, LanguageAutoCAD, VersioneAutoCAD, CodiceAutoCAD, CodiceAutoCADCriptato, PercorsoFileLoadAutoCAD)
                             End
@@ -896,7 +896,7 @@ Public Class Form1
                     ProfiloCorrente = ListView1.Items(0).SubItems(5).Text
                     'Se non ci sono piu di un programma trovato (es: carico di bricscad15 64bit) 
                     'allora carico automaticamente altrimenti visualizzo le scelte:
-                    If ListView1.Items.Count = 1 And Readline5 = "no" Then
+                    If ListView1.Items.Count = 1 And LoaderAppurl = "no" Then
                         Me.Hide()
                         CompilaIcadLSP(PercorsoBricsCAD, VersioneBricsCAD, LanguageBricsCAD, ProfiloCorrente, Bit)
                         End
