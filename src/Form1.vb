@@ -11,17 +11,17 @@ Public Class Form1
     ''' AcadAppLoad values written at install are not touched here.
     ''' </summary>
     Private Sub RimuoviAppAutoCAD(ByVal VersioneCodAutoCAD As String, ByVal VersioneCriptAutoCAD As String)
-        Dim ValoreProcurato As String
-        Dim NumChiavi As String
-        Dim NumStartup As Integer
+        Dim FileToLoad As String
+        Dim NumStartup As String
+        Dim IndiceStartup As Integer
         Dim Trovato As String
         Dim KeySearched As String
         Dim KeySearchedRegistry As String
-        Dim IndiceNumStartup As Integer
+        Dim IndiceTrovato As Integer
         ' This is built the same way as at install time, with the placeholder replaced by the
         ' executable's folder. The uninstall must run from the folder used at install, or no entry
         ' will match.
-        ValoreProcurato = Replace(Label_FileToLoadForAutoCAD.Text, "<InstallPath>", Application.StartupPath)
+        FileToLoad = Replace(Label_FileToLoadForAutoCAD.Text, "<InstallPath>", Application.StartupPath)
         '----Utente corrente----
         KeySearched = "Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles"
         Using RegistryKey As RegistryKey = Registry.CurrentUser.OpenSubKey(KeySearched, True)
@@ -34,20 +34,20 @@ Public Class Form1
                     ' GetValue gives the default text when the NumStartup value is missing, but
                     ' Nothing when the Startup key itself does not exist. Nothing equals "" in VB,
                     ' so the "" test covers that case and the count becomes 0.
-                    NumChiavi = My.Computer.Registry.GetValue(KeySearchedRegistry, "NumStartup", "Chiave non Trovata")
-                    If NumChiavi = "Chiave non Trovata" Or NumChiavi = "" Then
-                        NumChiavi = 0
+                    NumStartup = My.Computer.Registry.GetValue(KeySearchedRegistry, "NumStartup", "Chiave non Trovata")
+                    If NumStartup = "Chiave non Trovata" Or NumStartup = "" Then
+                        NumStartup = 0
                     End If
                     Trovato = "no"
-                    NumStartup = 0
-                    ' Indexes 0 through NumChiavi are checked inclusive. If the path occurs more
+                    IndiceStartup = 0
+                    ' Indexes 0 through NumStartup are checked inclusive. If the path occurs more
                     ' than once, only the last matching index is kept.
-                    While NumStartup <= NumChiavi
-                        If My.Computer.Registry.GetValue(KeySearchedRegistry, NumStartup & "Startup", "Chiave non Trovata") = ValoreProcurato Then
+                    While IndiceStartup <= NumStartup
+                        If My.Computer.Registry.GetValue(KeySearchedRegistry, IndiceStartup & "Startup", "Chiave non Trovata") = FileToLoad Then
                             Trovato = "si"
-                            IndiceNumStartup = NumStartup
+                            IndiceTrovato = IndiceStartup
                         End If
-                        NumStartup = NumStartup + 1
+                        IndiceStartup = IndiceStartup + 1
                     End While
                     'Se trovato allora devo cancellare i dati legati a questa chieve e devo riscivere le nuove chiavi ed il valore dello startup aggiornato...
                     If Trovato = "si" Then
@@ -56,15 +56,15 @@ Public Class Form1
                         If RegKey IsNot Nothing Then
                             ' That value is deleted and the entries after it move down one place,
                             ' so the suite stays 1 to NumStartup when the count is lowered by one.
-                            RegKey.DeleteValue(IndiceNumStartup & "Startup")
-                            For IndiceSpostato As Integer = IndiceNumStartup + 1 To NumChiavi
+                            RegKey.DeleteValue(IndiceTrovato & "Startup")
+                            For IndiceSpostato As Integer = IndiceTrovato + 1 To NumStartup
                                 RegKey.SetValue((IndiceSpostato - 1) & "Startup", RegKey.GetValue(IndiceSpostato & "Startup"))
                                 RegKey.DeleteValue(IndiceSpostato & "Startup")
                             Next
                             RegKey.Close()
                         End If
-                        NumChiavi = NumChiavi - 1
-                        My.Computer.Registry.SetValue(KeySearchedRegistry, "NumStartup", NumChiavi)
+                        NumStartup = NumStartup - 1
+                        My.Computer.Registry.SetValue(KeySearchedRegistry, "NumStartup", NumStartup)
                     End If
                 Next key_name
             End If
@@ -83,33 +83,33 @@ Public Class Form1
                         If Not RegistryKey1 Is Nothing Then
                             For Each key_name1 In RegistryKey1.GetSubKeyNames
                                 KeySearchedRegistry = "HKEY_USERS\" & key_name & "\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name1 & "\Dialogs\Appload\Startup"
-                                NumChiavi = My.Computer.Registry.GetValue(KeySearchedRegistry, "NumStartup", "Chiave non Trovata")
-                                If NumChiavi = "Chiave non Trovata" Or NumChiavi = "" Then
-                                    NumChiavi = 0
+                                NumStartup = My.Computer.Registry.GetValue(KeySearchedRegistry, "NumStartup", "Chiave non Trovata")
+                                If NumStartup = "Chiave non Trovata" Or NumStartup = "" Then
+                                    NumStartup = 0
                                 End If
                                 Trovato = "no"
-                                NumStartup = 0
-                                While NumStartup <= NumChiavi
-                                    If My.Computer.Registry.GetValue(KeySearchedRegistry, NumStartup & "Startup", "Chiave non Trovata") = ValoreProcurato Then
+                                IndiceStartup = 0
+                                While IndiceStartup <= NumStartup
+                                    If My.Computer.Registry.GetValue(KeySearchedRegistry, IndiceStartup & "Startup", "Chiave non Trovata") = FileToLoad Then
                                         Trovato = "si"
-                                        IndiceNumStartup = NumStartup
+                                        IndiceTrovato = IndiceStartup
                                     End If
-                                    NumStartup = NumStartup + 1
+                                    IndiceStartup = IndiceStartup + 1
                                 End While
                                 'Se trovato allora devo cancellare i dati legati a questa chieve e devo riscivere le nuove chiavi ed il valore dello startup aggiornato...
                                 If Trovato = "si" Then
                                     Dim RegKey As Microsoft.Win32.RegistryKey
                                     RegKey = Microsoft.Win32.Registry.Users.OpenSubKey(key_name & "\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name1 & "\Dialogs\Appload\Startup", True)
                                     If RegKey IsNot Nothing Then
-                                        RegKey.DeleteValue(IndiceNumStartup & "Startup")
-                                        For IndiceSpostato As Integer = IndiceNumStartup + 1 To NumChiavi
+                                        RegKey.DeleteValue(IndiceTrovato & "Startup")
+                                        For IndiceSpostato As Integer = IndiceTrovato + 1 To NumStartup
                                             RegKey.SetValue((IndiceSpostato - 1) & "Startup", RegKey.GetValue(IndiceSpostato & "Startup"))
                                             RegKey.DeleteValue(IndiceSpostato & "Startup")
                                         Next
                                         RegKey.Close()
                                     End If
-                                    NumChiavi = NumChiavi - 1
-                                    My.Computer.Registry.SetValue(KeySearchedRegistry, "NumStartup", NumChiavi)
+                                    NumStartup = NumStartup - 1
+                                    My.Computer.Registry.SetValue(KeySearchedRegistry, "NumStartup", NumStartup)
                                 End If
                             Next key_name1
                         End If
@@ -227,9 +227,9 @@ Public Class Form1
     Private Sub ImpostaRegistroSistemaAutoCAD(ByVal PercorsoAutoCAD As String, ByVal LanguageAutoCAD As String, ByVal VersioneAutoCAD As String, ByVal VersioneCodAutoCAD As String, ByVal VersioneCriptAutoCAD As String, ByVal FileToLoad As String)
         Dim NumStartup As String
         Dim NumHistory As String
-        Dim Countdisp As Integer = 1
-        Dim HoMantenutoAutoCADPrecedente As String
-        HoMantenutoAutoCADPrecedente = "no"
+        Dim IndiceStartup As Integer = 1
+        Dim GiaPresente As String
+        GiaPresente = "no"
         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\Applications\AcadAppLoad", "LOADER", PercorsoAutoCAD & "\Appload.arx")
         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\Applications\AcadAppLoad", "SECURELOAD", PercorsoAutoCAD & "\Appload.arx")
         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\Applications\AcadAppLoad", "LOADCTRLS", "6", RegistryValueKind.DWord)
@@ -269,21 +269,21 @@ Public Class Form1
                     ' Open each Current User subkey.
                     Dim key_name As String
                     For Each key_name In RegistryKey.GetSubKeyNames
-                        HoMantenutoAutoCADPrecedente = "no"
-                        Countdisp = 0
+                        GiaPresente = "no"
+                        IndiceStartup = 0
                         NumStartup = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name & "\Dialogs\Appload\Startup", "NumStartup", "Chiave non Trovata")
                         If NumStartup = "Chiave non Trovata" Or NumStartup = "" Then
                             NumStartup = 0
                         End If
-                        While Countdisp <= NumStartup
-                            If My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name & "\Dialogs\Appload\Startup", Countdisp & "Startup", "Chiave non Trovata") = FileToLoad Then
-                                HoMantenutoAutoCADPrecedente = "si"
+                        While IndiceStartup <= NumStartup
+                            If My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name & "\Dialogs\Appload\Startup", IndiceStartup & "Startup", "Chiave non Trovata") = FileToLoad Then
+                                GiaPresente = "si"
                             End If
-                            Countdisp = Countdisp + 1
+                            IndiceStartup = IndiceStartup + 1
                         End While
                         ' Only a profile that doesn't already list FileToLoad gets a new entry, so
                         ' running the installer again adds no duplicate.
-                        If HoMantenutoAutoCADPrecedente = "no" Then
+                        If GiaPresente = "no" Then
                             ' NumStartup holds text here, but + with an Integer adds numerically.
                             ' So "2" becomes 3 and the new entry is 3Startup, not 21Startup.
                             ' History gets the next index after its own NumHistory entries.
@@ -311,19 +311,19 @@ Public Class Form1
                                 If Not RegistryKey1 Is Nothing Then
                                     Dim key_name1 As String
                                     For Each key_name1 In RegistryKey1.GetSubKeyNames
-                                        HoMantenutoAutoCADPrecedente = "no"
-                                        Countdisp = 0
+                                        GiaPresente = "no"
+                                        IndiceStartup = 0
                                         NumStartup = My.Computer.Registry.GetValue("HKEY_USERS\" & key_name & "\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name1 & "\Dialogs\Appload\Startup", "NumStartup", "Chiave non Trovata")
                                         If NumStartup = "Chiave non Trovata" Or NumStartup = "" Then
                                             NumStartup = 0
                                         End If
-                                        While Countdisp <= NumStartup
-                                            If My.Computer.Registry.GetValue("HKEY_USERS\" & key_name & "\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name1 & "\Dialogs\Appload\Startup", Countdisp & "Startup", "Chiave non Trovata") = FileToLoad Then
-                                                HoMantenutoAutoCADPrecedente = "si"
+                                        While IndiceStartup <= NumStartup
+                                            If My.Computer.Registry.GetValue("HKEY_USERS\" & key_name & "\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name1 & "\Dialogs\Appload\Startup", IndiceStartup & "Startup", "Chiave non Trovata") = FileToLoad Then
+                                                GiaPresente = "si"
                                             End If
-                                            Countdisp = Countdisp + 1
+                                            IndiceStartup = IndiceStartup + 1
                                         End While
-                                        If HoMantenutoAutoCADPrecedente = "no" Then
+                                        If GiaPresente = "no" Then
                                             NumStartup = NumStartup + 1
                                             NumHistory = My.Computer.Registry.GetValue("HKEY_USERS\" & key_name & "\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name1 & "\Dialogs\Appload\History", "NumHistory", 0) + 1
                                             My.Computer.Registry.SetValue("HKEY_USERS\" & key_name & "\Software\Autodesk\AutoCAD\" & VersioneCodAutoCAD & "\" & VersioneCriptAutoCAD & "\profiles\" & key_name1 & "\Dialogs\Appload\History", NumHistory & "Startup", FileToLoad)
