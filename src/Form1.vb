@@ -145,7 +145,7 @@ Public Class Form1
         LoaderAppurl = tr.ReadLine()
         LoadctrlAppurl = tr.ReadLine()
         tr.Close()
-        Dim caricaAutoCAD As String = "no"
+        Dim BloccoTrovato As String = "no"
 
         ' The temporary file sits beside the original, with the last four characters (.lsp)
         ' replaced: ...\Support\on_doc_load.lsp becomes ...\Support\on_doc_load_TMP.lsp.
@@ -155,20 +155,20 @@ Public Class Form1
         tw = New IO.StreamWriter(FilePercorsoBricsCAD_TMP)
         Mytext = tr.ReadLine
         If Mytext = ";;;BEGIN CODE FOR " & Split(SearchStr, "=")(1) Then
-            caricaAutoCAD = "si"
+            BloccoTrovato = "si"
         End If
-        If caricaAutoCAD <> "si" Then
+        If BloccoTrovato <> "si" Then
             ' And does not short-circuit, but comparing Nothing with a string is valid in VB
             ' (Nothing counts as ""). So end of file ends the loop without an error.
             While Mytext IsNot Nothing And Mytext <> ";;;BEGIN CODE FOR " & Split(SearchStr, "=")(1)
                 tw.WriteLine(Mytext)
                 Mytext = tr.ReadLine
                 If Mytext = ";;;BEGIN CODE FOR " & Split(SearchStr, "=")(1) Then
-                    caricaAutoCAD = "si"
+                    BloccoTrovato = "si"
                 End If
             End While
         End If
-        If caricaAutoCAD = "si" Then
+        If BloccoTrovato = "si" Then
             ' Lines up to and including the END marker are dropped. If no END marker follows, the
             ' rest of the file is dropped too.
             While Mytext IsNot Nothing And Mytext <> ";;;END CODE FOR " & Split(SearchStr, "=")(1)
@@ -446,24 +446,24 @@ Public Class Form1
             tw.Close()
         Else
             'Primo carico il contenuto attualmente presente nel file on_doc_load.lsp e mi copio il contenuto in una variabile. Ripulisco il file di partenza copiando il solo contenuto del file on_doc_load.lsp originale, poi faccio seguire il codice relativo al nuovo programma da caricare
-            Dim caricaAutoCAD As String = "no"
+            Dim BloccoTrovato As String = "no"
             FilePercorsoBricsCAD_TMP = PercorsoBricsCAD.Substring(0, Len(PercorsoBricsCAD) - 4) & "_TMP.lsp"
             tr = New IO.StreamReader(PercorsoBricsCAD, GetEncoding(1252))
             tw = New IO.StreamWriter(FilePercorsoBricsCAD_TMP)
             Mytext = tr.ReadLine
             If Mytext = ";;;BEGIN CODE FOR " & Split(SearchStr, "=")(1) Then
-                caricaAutoCAD = "si"
+                BloccoTrovato = "si"
             End If
-            If caricaAutoCAD <> "si" Then
+            If BloccoTrovato <> "si" Then
                 While Mytext IsNot Nothing And Mytext <> ";;;BEGIN CODE FOR " & Split(SearchStr, "=")(1)
                     tw.WriteLine(Mytext)
                     Mytext = tr.ReadLine
                     If Mytext = ";;;BEGIN CODE FOR " & Split(SearchStr, "=")(1) Then
-                        caricaAutoCAD = "si"
+                        BloccoTrovato = "si"
                     End If
                 End While
             End If
-            If caricaAutoCAD = "si" Then
+            If BloccoTrovato = "si" Then
                 While Mytext IsNot Nothing And Mytext <> ";;;END CODE FOR " & Split(SearchStr, "=")(1)
                     Mytext = tr.ReadLine
                 End While
@@ -566,7 +566,7 @@ Public Class Form1
         Dim PercorsoBricsCAD As String
         Dim LanguageBricsCAD As String
         Dim VersioneBricsCAD As String
-        Dim Bitup As String
+        Dim Bit As String
         If (ListView1.CheckedItems.Count < 1) Then
             MsgBox((StringaLocalizzata("Non è stato selezionato alcun CAD!") & Chr(13) & StringaLocalizzata("Selezionare un CAD per continuare.")), MsgBoxStyle.Critical)
         Else
@@ -575,7 +575,7 @@ Public Class Form1
             For Each lvi In ListView1.CheckedItems
                 CadScelto = lvi.Text
                 If CadScelto = "BricsCAD" Then
-                    Bitup = lvi.SubItems(2).Text
+                    Bit = lvi.SubItems(2).Text
                     ' The path column always ends in a backslash, ensured during detection, so the
                     ' file name can be appended directly.
                     PercorsoBricsCAD = lvi.SubItems(4).Text & "Support\on_doc_load.lsp"
@@ -583,7 +583,7 @@ Public Class Form1
                     VersioneBricsCAD = lvi.SubItems(1).Text
                     ProfiloCorrente = lvi.SubItems(5).Text
                     'Questo serve ad individuare il messaggio da inviare, da text a lisp per il controllo delle diverse installazioni della medesima app su BricsCAD.
-                    CompilaIcadLSP(PercorsoBricsCAD, VersioneBricsCAD, LanguageBricsCAD, ProfiloCorrente, Bitup)
+                    CompilaIcadLSP(PercorsoBricsCAD, VersioneBricsCAD, LanguageBricsCAD, ProfiloCorrente, Bit)
                 End If
                 ' InStr accepts any product name containing "AutoCAD". The automatic install and
                 ' the -U removal in Form1_Load match only the exact name "AutoCAD".
@@ -821,17 +821,17 @@ Public Class Form1
                         ' These subkey names and their ACAD- subkeys are stored in the hidden code
                         ' columns. The Startup-suite and AcadAppLoad paths are built from them.
                         For Each VersioneCodice As String In RegistryKey.GetSubKeyNames
-                            Dim registryKey2 As String = "SOFTWARE\Autodesk\AutoCAD\" & VersioneCodice
-                            Using key_name As RegistryKey = Registry.LocalMachine.OpenSubKey(registryKey2, True)
-                                For Each VersioneCriptata As String In key_name.GetSubKeyNames
-                                    Dim dic As Object = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Autodesk\AutoCAD\" & VersioneCodice & "\" & VersioneCriptata, "ProductName", Nothing)
-                                    If Mid(VersioneCriptata, 1, 5) = "ACAD-" And dic <> "" Then
+                            Dim KeySearched1 As String = "SOFTWARE\Autodesk\AutoCAD\" & VersioneCodice
+                            Using RegistryKey1 As RegistryKey = Registry.LocalMachine.OpenSubKey(KeySearched1, True)
+                                For Each VersioneCriptata As String In RegistryKey1.GetSubKeyNames
+                                    Dim NomeProdotto As Object = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Autodesk\AutoCAD\" & VersioneCodice & "\" & VersioneCriptata, "ProductName", Nothing)
+                                    If Mid(VersioneCriptata, 1, 5) = "ACAD-" And NomeProdotto <> "" Then
                                         ' The name ends before the first " 2". For "AutoCAD 2015",
                                         ' nomeCad is "AutoCAD" and Mid starts at Len 7 + 2 = 9,
                                         ' giving "2015". The year must therefore be the first " 2"
                                         ' in ProductName.
-                                        nomeCad = Split(dic, " 2")(0)
-                                        VersioneAutoCAD = Mid(dic, Len(nomeCad) + 2, 4)
+                                        nomeCad = Split(NomeProdotto, " 2")(0)
+                                        VersioneAutoCAD = Mid(NomeProdotto, Len(nomeCad) + 2, 4)
                                         If ((Val(VersioneAutoCAD) >= MinAnnoAutoCAD) And (Val(VersioneAutoCAD) <= maxAnnoAutoCAD)) Then
                                             LanguageAutoCAD = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Autodesk\AutoCAD\" & VersioneCodice & "\" & VersioneCriptata, "Language", Nothing)
                                             PercorsoAutoCAD = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Autodesk\AutoCAD\" & VersioneCodice & "\" & VersioneCriptata, "AcadLocation", Nothing)
@@ -908,8 +908,8 @@ Public Class Form1
             ' Uninstall mode: BricsCAD rows lose the plug-in block in on_doc_load.lsp, and rows
             ' named exactly "AutoCAD" lose their Startup-suite entry.
             If ValoreComando1 = "-U" Then
-                Dim ErrCAD1 As String = "no"
-                Dim ErrCAD2 As String = "no"
+                Dim ErrBricsCAD As String = "no"
+                Dim ErrAutoCAD As String = "no"
                 For Each lvi As ListViewItem In ListView1.Items
                     CadScelto = lvi.Text
                     If CadScelto = "BricsCAD" Then
@@ -917,7 +917,7 @@ Public Class Form1
                         If Dir(PercorsoBricsCAD) <> "" Then
                             RimuoviAppBricsCAD(PercorsoBricsCAD)
                         End If
-                        ErrCAD1 = "si"
+                        ErrBricsCAD = "si"
                     End If
                     If CadScelto = "AutoCAD" Then
                         PercorsoAutoCAD = lvi.SubItems(4).Text
@@ -926,12 +926,12 @@ Public Class Form1
                         CodiceAutoCAD = lvi.SubItems(6).Text
                         CodiceAutoCADCriptato = lvi.SubItems(7).Text
                         RimuoviAppAutoCAD(CodiceAutoCAD, CodiceAutoCADCriptato)
-                        ErrCAD2 = "si"
+                        ErrAutoCAD = "si"
                     End If
                 Next
-                ' ErrCAD1 and ErrCAD2 are set for every BricsCAD or "AutoCAD" row processed, not
-                ' on failure. So this notice appears whenever anything was handled.
-                If ErrCAD1 = "si" Or ErrCAD2 = "si" Then
+                ' ErrBricsCAD and ErrAutoCAD are set for every BricsCAD or "AutoCAD" row processed,
+                ' not on failure. So this notice appears whenever anything was handled.
+                If ErrBricsCAD = "si" Or ErrAutoCAD = "si" Then
                     MsgBox((StringaLocalizzata("Purtroppo non è stato possibile eliminare eventuali percorsi di ricerca impostati da") & " '" & NomeApp.Text & "'." & Chr(13) & StringaLocalizzata("Questi percorsi di ricerca non generano alcun problema a BricsCAD") & "." & Chr(13) & Chr(13) & StringaLocalizzata("Eventualmente è possibile eliminarli manualmente avviando il comando") & ": " & Chr(13) & "- " & StringaLocalizzata("in BricsCAD: 'Impostazioni-->Impostazioni-->Opzioni Programma-->File'") & Chr(13) & "- " & StringaLocalizzata("in AutoCAD: 'Opzioni-->File-->Percorsi di ricerca dei file di supporto'")), MsgBoxStyle.Information)
                 End If
                 Me.Hide()
