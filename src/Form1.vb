@@ -413,34 +413,34 @@ Public Class Form1
                 ' This text is written into AutoLISP code, where a backslash inside a string
                 ' starts an escape. So the install folder has its backslashes doubled first:
                 ' C:\Programmi\App becomes C:\\Programmi\\App.
-                tw.WriteLine((Replace(SecPrefix, "<InstallPath>", Replace(Application.StartupPath, "\", "\\"))))
+                tw.WriteLine(Replace(SecPrefix, "<InstallPath>", Replace(Application.StartupPath, "\", "\\")))
             End If
             If VariabSystemStartup <> "" Then
-                tw.WriteLine((Replace(VariabSystemStartup, "<InstallPath>", Replace(Application.StartupPath, "\", "\\"))))
+                tw.WriteLine(Replace(VariabSystemStartup, "<InstallPath>", Replace(Application.StartupPath, "\", "\\")))
             End If
             If UseLispStartup <> "" Then
-                tw.WriteLine((Replace(UseLispStartup, "<InstallPath>", Replace(Application.StartupPath, "\", "\\"))))
+                tw.WriteLine(Replace(UseLispStartup, "<InstallPath>", Replace(Application.StartupPath, "\", "\\")))
             End If
             If AppTempPath <> "" Then
-                tw.WriteLine((Replace(AppTempPath, "<InstallPath>", Replace(Application.StartupPath, "\", "\\"))))
+                tw.WriteLine(Replace(AppTempPath, "<InstallPath>", Replace(Application.StartupPath, "\", "\\")))
             End If
             If StartupFolder <> "" Then
-                tw.WriteLine((Replace(StartupFolder, "<InstallPath>", Replace(Application.StartupPath, "\", "\\"))))
+                tw.WriteLine(Replace(StartupFolder, "<InstallPath>", Replace(Application.StartupPath, "\", "\\")))
             End If
             If RegCUStartupRiga1 <> "" Then
-                tw.WriteLine((Replace(RegCUStartupRiga1, "<InstallPath>", Replace(Application.StartupPath, "\", "\\"))))
+                tw.WriteLine(Replace(RegCUStartupRiga1, "<InstallPath>", Replace(Application.StartupPath, "\", "\\")))
             End If
             If RegCUStartupRiga2 <> "" Then
-                tw.WriteLine((Replace(RegCUStartupRiga2, "<InstallPath>", Replace(Application.StartupPath, "\", "\\"))))
+                tw.WriteLine(Replace(RegCUStartupRiga2, "<InstallPath>", Replace(Application.StartupPath, "\", "\\")))
             End If
             If RegLMStartupRiga1 <> "" Then
-                tw.WriteLine((Replace(RegLMStartupRiga1, "<InstallPath>", Replace(Application.StartupPath, "\", "\\"))))
+                tw.WriteLine(Replace(RegLMStartupRiga1, "<InstallPath>", Replace(Application.StartupPath, "\", "\\")))
             End If
             If RegLMStartupRiga2 <> "" Then
-                tw.WriteLine((Replace(RegLMStartupRiga2, "<InstallPath>", Replace(Application.StartupPath, "\", "\\"))))
+                tw.WriteLine(Replace(RegLMStartupRiga2, "<InstallPath>", Replace(Application.StartupPath, "\", "\\")))
             End If
             If RegCUPrefsPath <> "" Then
-                tw.WriteLine((Replace(RegCUPrefsPath, "<InstallPath>", Replace(Application.StartupPath, "\", "\\"))))
+                tw.WriteLine(Replace(RegCUPrefsPath, "<InstallPath>", Replace(Application.StartupPath, "\", "\\")))
             End If
             tw.WriteLine(";;;END CODE FOR " & Split(SearchStr, "=")(1))
             tw.Close()
@@ -547,7 +547,7 @@ Public Class Form1
             My.Computer.Registry.SetValue(KeyHomePath, "ACADLSPASDOC", 1)
         End If
         If LoaderAppurl = "yes" Then
-            MsgBox((StringaLocalizzata("Installazione di") & " " & Split(SearchStr, "=")(1) & " " & StringaLocalizzata("conclusa correttamente") & "."), MsgBoxStyle.Information)
+            MsgBox(StringaLocalizzata("Installazione di") & " " & Split(SearchStr, "=")(1) & " " & StringaLocalizzata("conclusa correttamente") & ".", MsgBoxStyle.Information)
         End If
     End Sub
     ''' <summary>
@@ -568,7 +568,7 @@ Public Class Form1
         Dim VersioneBricsCAD As String
         Dim Bit As String
         If (ListView1.CheckedItems.Count < 1) Then
-            MsgBox((StringaLocalizzata("Non è stato selezionato alcun CAD!") & Chr(13) & StringaLocalizzata("Selezionare un CAD per continuare.")), MsgBoxStyle.Critical)
+            MsgBox(StringaLocalizzata("Non è stato selezionato alcun CAD!") & Chr(13) & StringaLocalizzata("Selezionare un CAD per continuare."), MsgBoxStyle.Critical)
         Else
             'Individuo quale CAD è stato risultato essere selezionato....
             Dim lvi As ListViewItem
@@ -597,7 +597,7 @@ Public Class Form1
                     ImpostaRegistroSistemaAutoCAD(PercorsoAutoCAD, LanguageAutoCAD, VersioneAutoCAD, CodiceAutoCAD, CodiceAutoCADCriptato, PercorsoFileLoadAutoCAD)
                 End If
             Next
-            MsgBox((StringaLocalizzata("Configurazione del CAD applicata correttamente.")), MsgBoxStyle.Information)
+            MsgBox(StringaLocalizzata("Configurazione del CAD applicata correttamente."), MsgBoxStyle.Information)
             ' End stops the process at once, so FormClosing and its confirmation prompt are not
             ' raised.
             Me.Hide()
@@ -607,7 +607,7 @@ Public Class Form1
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         Dim Questione As DialogResult
         ' Only Yes ends the program.
-        Questione = MsgBox((StringaLocalizzata("ATTENZIONE!!") & Chr(13) & Chr(13) & StringaLocalizzata("Sei sicuro di voler chiudere questa finestra senza installare l'applicazione") & " '" & NomeApp.Text & "'?" & Chr(13) & StringaLocalizzata("In questo caso l'applicazione non potrà funzionare...") & Chr(13) & Chr(13) & StringaLocalizzata("Continuare con la chiusura?")), MsgBoxStyle.YesNoCancel + MsgBoxStyle.Exclamation)
+        Questione = MsgBox(StringaLocalizzata("ATTENZIONE!!") & Chr(13) & Chr(13) & StringaLocalizzata("Sei sicuro di voler chiudere questa finestra senza installare l'applicazione") & " '" & NomeApp.Text & "'?" & Chr(13) & StringaLocalizzata("In questo caso l'applicazione non potrà funzionare...") & Chr(13) & Chr(13) & StringaLocalizzata("Continuare con la chiusura?"), MsgBoxStyle.YesNoCancel + MsgBoxStyle.Exclamation)
         If Questione = MsgBoxResult.Yes Then
             End
         End If
@@ -661,7 +661,7 @@ Public Class Form1
         ' Writing HKEY_LOCAL_MACHINE and other users' hives needs elevation, so the program stops
         ' at once without it.
         If DirectCast(Thread.CurrentPrincipal, WindowsPrincipal).IsInRole(WindowsBuiltInRole.Administrator) = False Then
-            MsgBox((StringaLocalizzata("Questo programma deve essere avviato con i diritti di amministratore!") & Chr(13) & StringaLocalizzata("Cliccare il tasto destro del mouse sul file eseguibile e selezionare 'Esegui come amministratore'") & "."), MsgBoxStyle.Critical)
+            MsgBox(StringaLocalizzata("Questo programma deve essere avviato con i diritti di amministratore!") & Chr(13) & StringaLocalizzata("Cliccare il tasto destro del mouse sul file eseguibile e selezionare 'Esegui come amministratore'") & ".", MsgBoxStyle.Critical)
             End
         End If
         Dim ValoreComando1 As String = ""
@@ -680,7 +680,7 @@ Public Class Form1
         ' Without FindCAD.txt an install ends with an error. With -U, nothing below runs.
         If Dir(fnm) = "" Then
             If (ValoreComando1 <> "-U") Then
-                MsgBox((StringaLocalizzata("FindCAD: Impossibile importare l'applicazione in") & " " & ValoreComando2 & "." & Chr(13) & StringaLocalizzata("Pacchetto di installazione corrotto") & "."), MsgBoxStyle.Critical)
+                MsgBox(StringaLocalizzata("FindCAD: Impossibile importare l'applicazione in") & " " & ValoreComando2 & "." & Chr(13) & StringaLocalizzata("Pacchetto di installazione corrotto") & ".", MsgBoxStyle.Critical)
                 Me.Hide()
                 End
             End If
@@ -815,7 +815,7 @@ Public Class Form1
             '-Individuare carico AutoCAD!                                          *
             '************************************************************************
             If ValoreComando2 = "AutoCAD" Or ValoreComando2 = "" Then
-                KeySearched = ("SOFTWARE\Autodesk\AutoCAD")
+                KeySearched = "SOFTWARE\Autodesk\AutoCAD"
                 Using RegistryKey As RegistryKey = Registry.LocalMachine.OpenSubKey(KeySearched, True)
                     If Not (RegistryKey Is Nothing) Then
                         ' These subkey names and their ACAD- subkeys are stored in the hidden code
@@ -932,7 +932,7 @@ Public Class Form1
                 ' ErrBricsCAD and ErrAutoCAD are set for every BricsCAD or "AutoCAD" row processed,
                 ' not on failure. So this notice appears whenever anything was handled.
                 If ErrBricsCAD = "si" Or ErrAutoCAD = "si" Then
-                    MsgBox((StringaLocalizzata("Purtroppo non è stato possibile eliminare eventuali percorsi di ricerca impostati da") & " '" & NomeApp.Text & "'." & Chr(13) & StringaLocalizzata("Questi percorsi di ricerca non generano alcun problema a BricsCAD") & "." & Chr(13) & Chr(13) & StringaLocalizzata("Eventualmente è possibile eliminarli manualmente avviando il comando") & ": " & Chr(13) & "- " & StringaLocalizzata("in BricsCAD: 'Impostazioni-->Impostazioni-->Opzioni Programma-->File'") & Chr(13) & "- " & StringaLocalizzata("in AutoCAD: 'Opzioni-->File-->Percorsi di ricerca dei file di supporto'")), MsgBoxStyle.Information)
+                    MsgBox(StringaLocalizzata("Purtroppo non è stato possibile eliminare eventuali percorsi di ricerca impostati da") & " '" & NomeApp.Text & "'." & Chr(13) & StringaLocalizzata("Questi percorsi di ricerca non generano alcun problema a BricsCAD") & "." & Chr(13) & Chr(13) & StringaLocalizzata("Eventualmente è possibile eliminarli manualmente avviando il comando") & ": " & Chr(13) & "- " & StringaLocalizzata("in BricsCAD: 'Impostazioni-->Impostazioni-->Opzioni Programma-->File'") & Chr(13) & "- " & StringaLocalizzata("in AutoCAD: 'Opzioni-->File-->Percorsi di ricerca dei file di supporto'"), MsgBoxStyle.Information)
                 End If
                 Me.Hide()
                 End
@@ -947,7 +947,7 @@ Public Class Form1
     End Sub
     Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Dim Questione As DialogResult
-        Questione = MsgBox((StringaLocalizzata("ATTENZIONE!!") & Chr(13) & Chr(13) & StringaLocalizzata("Sei sicuro di voler chiudere questa finestra senza installare l'applicazione") & " '" & NomeApp.Text & "'?" & Chr(13) & StringaLocalizzata("In questo caso l'applicazione non potrà funzionare...") & Chr(13) & Chr(13) & StringaLocalizzata("Continuare con la chiusura?")), MsgBoxStyle.YesNoCancel + MsgBoxStyle.Exclamation)
+        Questione = MsgBox(StringaLocalizzata("ATTENZIONE!!") & Chr(13) & Chr(13) & StringaLocalizzata("Sei sicuro di voler chiudere questa finestra senza installare l'applicazione") & " '" & NomeApp.Text & "'?" & Chr(13) & StringaLocalizzata("In questo caso l'applicazione non potrà funzionare...") & Chr(13) & Chr(13) & StringaLocalizzata("Continuare con la chiusura?"), MsgBoxStyle.YesNoCancel + MsgBoxStyle.Exclamation)
         If Questione = MsgBoxResult.Yes Then
             End 'Esce dal programma 
         Else
@@ -955,7 +955,7 @@ Public Class Form1
         End If
     End Sub
     Private Sub PictureBox1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox1.Click
-        MsgBox((StringaLocalizzata("Realizzato da") & " SelviVel" & " di Solvator Galvirel" & Chr(13) & "web: http://www.selvivel.example" & Chr(13) & "email: infoweb@selvivel.example" & Chr(13) & Chr(13) & StringaLocalizzata("Tutti i diritti sono riservati.")), MsgBoxStyle.OkOnly)
+        MsgBox(StringaLocalizzata("Realizzato da") & " SelviVel" & " di Solvator Galvirel" & Chr(13) & "web: http://www.selvivel.example" & Chr(13) & "email: infoweb@selvivel.example" & Chr(13) & Chr(13) & StringaLocalizzata("Tutti i diritti sono riservati."), MsgBoxStyle.OkOnly)
     End Sub
     ''' <summary>
     ''' Looks up Stringa in FindCAD.lng next to the executable, read as Windows-1252, one
