@@ -4,7 +4,6 @@ Imports System.Threading
 Imports System.Text.Encoding
 
 Public Class Form1
-    Private Property NullReferenceException As String()
     ''' <summary>
     ''' Removes the plug-in's startup file from the AutoCAD Startup suite (Dialogs\Appload\Startup)
     ''' of every profile. It does the current user first, then each hive under HKEY_USERS. The
